@@ -1,0 +1,101 @@
+using System;
+using System.Collections.Generic;
+using System.Configuration;
+using System.Diagnostics;
+using System.IO;
+using System.Net.Sockets;
+using System.Net.WebSockets;
+using System.Text;
+using System.Threading;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace WelbeNor.Tests
+{
+    /// <summary>
+    /// The built WelbeNor.exe run by mono-service with its own config, and a WebSocket client on
+    /// the address that config names. Its stderr, where the reader stand-in reports device
+    /// actions, is kept.
+    /// </summary>
+    public sealed class Service : IDisposable
+    {
+        private readonly Process process;
+        private readonly ClientWebSocket client = new ClientWebSocket();
+        private readonly List<string> errors = new List<string>();
+
+        public Service()
+        {
+            string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WelbeNor.exe");
+            var settings = ConfigurationManager.OpenExeConfiguration(exe).AppSettings.Settings;
+            string ip = settings["APWebSocketIP"].Value;
+            int port = int.Parse(settings["APWebSocketPort"].Value);
+            string lockFile = Path.Combine(Path.GetTempPath(), "WelbeNor-" + Guid.NewGuid() + ".lock");
+            process = Process.Start(new ProcessStartInfo("mono-service", "--no-daemon -l:" + lockFile + " \"" + exe + "\"")
+            {
+                UseShellExecute = false,
+                RedirectStandardError = true,
+                WorkingDirectory = Path.GetDirectoryName(exe)
+            });
+            process.ErrorDataReceived += (s, e) => { lock (errors) errors.Add(e.Data); };
+            process.BeginErrorReadLine();
+            for (int i = 0; ; i++)
+            {
+                try
+                {
+                    new TcpClient(ip, port).Close();
+                    break;
+                }
+                catch (SocketException) when (i < 100)
+                {
+                    Thread.Sleep(100);
+                }
+            }
+            client.ConnectAsync(new Uri("ws://" + ip + ":" + port + "/"), CancellationToken.None).Wait();
+        }
+
+        public void Post(string frame)
+        {
+            byte[] data = Encoding.ASCII.GetBytes(frame);
+            client.SendAsync(new ArraySegment<byte>(data), WebSocketMessageType.Text, true, CancellationToken.None).Wait();
+        }
+
+        /// <summary>Sends one frame and returns the service's answer.</summary>
+        public string Send(string frame)
+        {
+            Post(frame);
+            var buffer = new byte[4096];
+            var reply = client.ReceiveAsync(new ArraySegment<byte>(buffer), CancellationToken.None);
+            Assert.True(reply.Wait(5000), "no answer to " + frame);
+            return Encoding.ASCII.GetString(buffer, 0, reply.Result.Count);
+        }
+
+        /// <summary>Opens the reader's port.</summary>
+        public void Connect()
+        {
+            Assert.Equal("0202150003", Send("0205150000000003"));
+        }
+
+        /// <summary>Whether the service's stderr shows this line within a few seconds.</summary>
+        public bool Logged(string line)
+        {
+            for (int i = 0; i < 50; i++)
+            {
+                lock (errors)
+                {
+                    if (errors.Contains(line))
+                        return true;
+                }
+                Thread.Sleep(100);
+            }
+            return false;
+        }
+
+        public void Dispose()
+        {
+            client.Abort();
+            process.Kill();
+            process.WaitForExit();
+        }
+    }
+}
