@@ -310,8 +310,8 @@ namespace WelbeNor
 
         #region 设备通信接口
         /// <summary>
-        /// One handler with two layouts chosen by the length byte. A length of 0x02 beeps using the
-        /// single byte at [3]. A length of 0x04 passes three bytes from [3] to rf_change_wait_time.
+        /// One handler with two layouts chosen by the length byte. A length of 0x02 sets the antenna
+        /// from the single byte at [3]. A length of 0x04 passes three bytes from [3] to rf_change_wait_time.
         /// Any other length is rejected with -2.
         /// </summary>
         public static void ComRfAntenna()
@@ -335,7 +335,7 @@ namespace WelbeNor
             int iResult;
             
             if (Constants.cGbReceData[1] == 0x02)
-                iResult = rf_beep(iDevice, Constants.cGbReceData[3]);
+                iResult = rf_antenna_sta(iDevice, Constants.cGbReceData[3]);
             else
                 iResult = rf_change_wait_time(iDevice, ref Constants.cGbReceData[3], 0x03);
             if (iResult != 0)
@@ -580,7 +580,7 @@ namespace WelbeNor
             AnswerOK();
         }
 
-        //获取获发声音指令
+        //指示灯控制指令
         public static void ComRfLight()
         {
             Int16 iDevice = 0;
@@ -600,7 +600,7 @@ namespace WelbeNor
                 return;
             }
             cBrightTime = Constants.cGbReceData[3];
-            iResult = rf_beep(iDevice, cBrightTime);
+            iResult = rf_light(iDevice, cBrightTime);
             if (iResult != 0)
             {
                 AnswerErr((int)(iResult));
@@ -626,9 +626,7 @@ namespace WelbeNor
             byte[] pSnr = new byte[10];
             UInt16 pTagType = 0x00;
             Byte pLen = 0x00;
-            // srcLen stays 0 for the select call. pSize receives the library's size output but is
-            // not returned to the client.
-            Byte srcLen = 0x00;
+            // pSize receives the library's size output but is not returned to the client.
             SByte pSize = 0x00;
 
             if (!bConnectedDevice)
@@ -664,7 +662,7 @@ namespace WelbeNor
             }
 
 
-            iResult = rf_select(iDevice, ref pSnr[0], srcLen, ref pSize);
+            iResult = rf_select(iDevice, ref pSnr[0], pLen, ref pSize);
             if (iResult == 0)
             {
                 Constants.nGbRetLen = 1 + pLen;
@@ -1362,6 +1360,7 @@ namespace WelbeNor
                 AnswerErr((int)(-2));
                 return;
             }
+            cSectorNo = Constants.cGbReceData[3];
 
             iResult = rf_NFC_Select_Sector(iDevice, cSectorNo);
             if (iResult != 0)

@@ -70,10 +70,34 @@ namespace WelbeNor.Tests
             return Encoding.ASCII.GetString(buffer, 0, reply.Result.Count);
         }
 
+        /// <summary>Sends the frame for a command and its hex parameters, and returns the answer.</summary>
+        public string Call(int command, string parameters = "")
+        {
+            return Send("02" + (parameters.Length / 2 + 1).ToString("X2") + command.ToString("X2") + parameters + "03");
+        }
+
+        /// <summary>The answer to a command that succeeded with this hex data.</summary>
+        public static string Ok(int command, string data = "")
+        {
+            return "02" + (data.Length / 2 + 2).ToString("X2") + command.ToString("X2") + "00" + data + "03";
+        }
+
+        /// <summary>The answer to a command that failed with this code.</summary>
+        public static string Err(int command, int code)
+        {
+            return "0202" + command.ToString("X2") + ((byte)code).ToString("X2") + "03";
+        }
+
+        /// <summary>Asserts that the reader refuses the command: an error answer, whatever its code.</summary>
+        public void Refused(int command, string parameters = "")
+        {
+            Assert.Matches("^0202" + command.ToString("X2") + "(?!00)[0-9A-F]{2}03$", Call(command, parameters));
+        }
+
         /// <summary>Opens the reader's port.</summary>
         public void Connect()
         {
-            Assert.Equal("0202150003", Send("0205150000000003"));
+            Assert.Equal(Ok(0x15), Call(0x15, "00000000"));
         }
 
         /// <summary>Whether the service's stderr shows this line within a few seconds.</summary>
