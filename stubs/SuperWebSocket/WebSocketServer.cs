@@ -76,13 +76,22 @@ namespace SuperWebSocket
 
         private void Serve(TcpClient client)
         {
-            NetworkStream stream = client.GetStream();
-            if (!Handshake(stream))
+            WebSocket socket;
+            try
+            {
+                NetworkStream stream = client.GetStream();
+                if (!Handshake(stream))
+                {
+                    client.Close();
+                    return;
+                }
+                socket = WebSocketProtocol.CreateFromStream(stream, true, null, TimeSpan.FromSeconds(30));
+            }
+            catch (IOException)
             {
                 client.Close();
                 return;
             }
-            WebSocket socket = WebSocketProtocol.CreateFromStream(stream, true, null, TimeSpan.FromSeconds(30));
             WebSocketSession session = new WebSocketSession(socket, client);
             lock (sessions)
             {
