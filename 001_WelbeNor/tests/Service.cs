@@ -23,6 +23,7 @@ namespace WelbeNor.Tests
         private readonly Process process;
         private readonly ClientWebSocket client = new ClientWebSocket();
         private readonly List<string> errors = new List<string>();
+        private readonly string lockFile = Path.Combine(Path.GetTempPath(), "WelbeNor-" + Guid.NewGuid() + ".lock");
 
         public Service()
         {
@@ -30,7 +31,6 @@ namespace WelbeNor.Tests
             var settings = ConfigurationManager.OpenExeConfiguration(exe).AppSettings.Settings;
             string ip = settings["APWebSocketIP"].Value;
             int port = int.Parse(settings["APWebSocketPort"].Value);
-            string lockFile = Path.Combine(Path.GetTempPath(), "WelbeNor-" + Guid.NewGuid() + ".lock");
             process = Process.Start(new ProcessStartInfo("mono-service", "--no-daemon -l:" + lockFile + " \"" + exe + "\"")
             {
                 UseShellExecute = false,
@@ -120,6 +120,7 @@ namespace WelbeNor.Tests
             client.Abort();
             process.Kill();
             process.WaitForExit();
+            File.Delete(lockFile);
         }
     }
 }
