@@ -265,9 +265,14 @@ namespace WelbeNor
             // marker bytes and the terminator gives 4 more. With data at index 4, the terminator
             // lands at 4+(nGbRetLen-1), directly after the data.
             nLingth = 4 + Constants.nGbRetLen;
+            // The length byte holds nLingth-3, at most 255, so a reply of more than 253 data
+            // bytes cannot be framed and is answered as an overflow error.
+            if (nLingth - 3 > 0xFF)
+            {
+                AnswerErr(Constants.MI_OVERFLOW_ERR);
+                return;
+            }
             Constants.cGbReceData[0] = 0x02;
-            // Convert.ToByte throws OverflowException if nLingth-3 exceeds 255. That happens when
-            // a reply carries more than 254 data bytes.
             Constants.cGbReceData[1] = System.Convert.ToByte(nLingth - 3);
             Constants.cGbReceData[3] = System.Convert.ToByte(0x00);
             // The terminator overwrites whatever request byte sat at that index. It must be

@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Configuration;
+using System.Runtime.CompilerServices;
 using System.ServiceProcess;
 using System.Timers;
 
@@ -275,12 +276,15 @@ namespace WelbeNor
             this.server = new WebSocketServer();
             if (!this.server.Setup(ip, int.Parse(port), null, null, null, null, null))
             {
-                return;
+                throw new ConfigurationErrorsException("APWebSocketIP/APWebSocketPort " + ip + ":" + port + " is not a valid address");
             }
             this.server.NewSessionConnected += new SessionHandler<WebSocketSession>(this.server_NewSessionConnected);
             this.server.SessionClosed += new SessionHandler<WebSocketSession, CloseReason>(this.server_SessionClosed);
             this.server.NewMessageReceived += new SessionHandler<WebSocketSession, string>(this.server_NewMessageReceived);
-            this.server.Start();
+            if (!this.server.Start())
+            {
+                throw new InvalidOperationException("The WebSocket server could not listen on " + ip + ":" + port);
+            }
         }
 
         protected override void OnStop()
@@ -301,6 +305,9 @@ namespace WelbeNor
             return false;
         }
 
+        // Sessions deliver their messages on their own threads, and every command shares the static
+        // frame buffer and reply text, so one message is handled at a time.
+        [MethodImpl(MethodImplOptions.Synchronized)]
         private void server_NewMessageReceived(WebSocketSession session, string value)
         {
             if (value.Substring(0, 2) == "02")

@@ -1,3 +1,7 @@
+using System.Linq;
+using System.Net.WebSockets;
+using System.Threading;
+using System.Threading.Tasks;
 using Xunit;
 
 namespace WelbeNor.Tests
@@ -20,6 +24,22 @@ namespace WelbeNor.Tests
             Assert.Equal(Service.Ok(0x17, "314022071900002A"), service.Call(0x17));
             Assert.Equal(Service.Ok(0x07), service.Call(0x07));
             Assert.Equal(Service.Err(0x06, -100), service.Call(0x06));
+        }
+
+        [Fact]
+        public void AnswersTwoClientsSendingAtOnceEachWithItsOwnReply()
+        {
+            service.Connect();
+            using (var other = new ClientWebSocket())
+            {
+                other.ConnectAsync(service.Address, CancellationToken.None).Wait();
+                Task<string[]> hardware = Task.Run(() => Enumerable.Range(0, 2000).Select(i => Service.Send(other, "02011603")).ToArray());
+                for (int i = 0; i < 2000; i++)
+                {
+                    Assert.Equal(Service.Ok(0x06, "0213"), service.Call(0x06));
+                }
+                Assert.All(hardware.Result, reply => Assert.Equal(Service.Ok(0x16, "5231"), reply));
+            }
         }
 
         [Fact]

@@ -25,6 +25,9 @@ namespace WelbeNor.Tests
         private readonly List<string> errors = new List<string>();
         private readonly string lockFile = Path.Combine(Path.GetTempPath(), "WelbeNor-" + Guid.NewGuid() + ".lock");
 
+        /// <summary>The WebSocket address that the service's config names.</summary>
+        public readonly Uri Address;
+
         public Service()
         {
             string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WelbeNor.exe");
@@ -51,10 +54,16 @@ namespace WelbeNor.Tests
                     Thread.Sleep(100);
                 }
             }
-            client.ConnectAsync(new Uri("ws://" + ip + ":" + port + "/"), CancellationToken.None).Wait();
+            Address = new Uri("ws://" + ip + ":" + port + "/");
+            client.ConnectAsync(Address, CancellationToken.None).Wait();
         }
 
         public void Post(string frame)
+        {
+            Post(client, frame);
+        }
+
+        private static void Post(ClientWebSocket client, string frame)
         {
             byte[] data = Encoding.ASCII.GetBytes(frame);
             client.SendAsync(new ArraySegment<byte>(data), WebSocketMessageType.Text, true, CancellationToken.None).Wait();
@@ -63,7 +72,13 @@ namespace WelbeNor.Tests
         /// <summary>Sends one frame and returns the service's answer.</summary>
         public string Send(string frame)
         {
-            Post(frame);
+            return Send(client, frame);
+        }
+
+        /// <summary>Sends one frame on another client and returns the service's answer.</summary>
+        public static string Send(ClientWebSocket client, string frame)
+        {
+            Post(client, frame);
             var buffer = new byte[4096];
             var reply = client.ReceiveAsync(new ArraySegment<byte>(buffer), CancellationToken.None);
             Assert.True(reply.Wait(5000), "no answer to " + frame);

@@ -38,9 +38,17 @@ namespace SuperWebSocket
             return true;
         }
 
+        // False when the address cannot be listened on, such as a port already in use.
         public bool Start()
         {
-            listener.Start();
+            try
+            {
+                listener.Start();
+            }
+            catch (SocketException)
+            {
+                return false;
+            }
             new Thread(AcceptLoop) { IsBackground = true }.Start();
             return true;
         }
