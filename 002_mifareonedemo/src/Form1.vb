@@ -32,13 +32,13 @@ Public Class Form1
         Dim st As Integer
         Dim port, baud As Integer
 
-        comOpen = 0
         intDevice = 0
         ' The items start at COM1, so index 0 maps to port 1.
         port = cboCOM.SelectedIndex + 1
 
         If port = Nothing Then
             lbl_Info.Text = "请选择串口"
+            Exit Sub
         End If
 
         ' CInt throws if the box holds text that is not a number.
@@ -46,6 +46,7 @@ Public Class Form1
 
         If baud = Nothing Then
             lbl_Info.Text = "请选择串口"
+            Exit Sub
         End If
         
         'COM已经打开，关闭COM

@@ -10,9 +10,13 @@ Imports Xunit
 ''' </summary>
 Public Class Form1Tests
 
+    ''' <summary>The port stays open from one test to the next: Connect closes it first.</summary>
     Private Shared Function ShowForm() As Form1
         Dim form As New Form1()
         form.Show()
+        If comOpen = 1 Then
+            form.btnConnect.PerformClick()
+        End If
         Return form
     End Function
 
@@ -41,10 +45,10 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub WithNoPortFailsToOpenAndThenAsksToReopenBeforeFindingACard()
+    Public Sub WithNoPortAsksForAPortAndThenToReopenBeforeFindingACard()
         Using form = ShowForm()
             form.cboCOM.SelectedIndex = -1
-            Click(form, form.btnConnect, "串口打开失败")
+            Click(form, form.btnConnect, "请选择串口")
             Click(form, form.btnRequest, "串口打开失败，请重新打开串口")
         End Using
     End Sub
