@@ -325,7 +325,7 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
@@ -334,7 +334,7 @@ namespace WelbeNor
             if (Constants.cGbReceData[1] != 0x02
                 &&Constants.cGbReceData[1] != 0x04)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             int iResult;
@@ -345,7 +345,7 @@ namespace WelbeNor
                 iResult = rf_change_wait_time(iDevice, ref Constants.cGbReceData[3], 0x03);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return; ;
             }
 
@@ -362,18 +362,18 @@ namespace WelbeNor
             UInt32 pVer = 0;
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = lib_ver(ref pVer);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             // For example, pVer=0x0000_0213 gives [4]=0x02 and [5]=0x13. nGbRetLen=3 covers the
@@ -391,13 +391,13 @@ namespace WelbeNor
         {
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             int iResult = rf_ClosePort();
@@ -408,7 +408,7 @@ namespace WelbeNor
                 AnswerOK();
             }
             else
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
         }
 
         //通信端口打开
@@ -420,7 +420,7 @@ namespace WelbeNor
 
             if (Constants.cGbReceData[1] != 0x05)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             // Cleared before reopening so that any failure from here on leaves the handlers
@@ -449,7 +449,7 @@ namespace WelbeNor
                 bConnectedDevice = false; ;
                 // Has no effect on the error frame, which AnswerErr builds at a fixed 5 bytes.
                 Constants.nGbRetLen = 1;
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
             }
         }
 
@@ -462,18 +462,18 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = rf_get_model(iDevice, ref pData[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -500,18 +500,18 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = rf_get_snr(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             // Zero bytes returned gives an OK frame with status only.
@@ -533,20 +533,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cMsec = Constants.cGbReceData[3];
             iResult = rf_beep(iDevice, cMsec);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -564,20 +564,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cType = Constants.cGbReceData[3];
             iResult = rf_init_type(iDevice, cType);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -595,20 +595,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cBrightTime = Constants.cGbReceData[3];
             iResult = rf_light(iDevice, cBrightTime);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -636,12 +636,12 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cMode = Constants.cGbReceData[3];
@@ -649,13 +649,13 @@ namespace WelbeNor
             iResult = rf_request(iDevice, cMode, ref pTagType);
             if (iResult != 0)
             {
-                AnswerErr((int)(-10));
+                AnswerErr(Constants.COMM_TYPEA_REQUEST_ERR);
                 return;
             }
             iResult = rf_anticoll(iDevice, bcnt, ref pSnr[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(-11));
+                AnswerErr(Constants.COMM_TYPEA_ANTICOLL_ERR);
                 return;
             }
 
@@ -675,7 +675,7 @@ namespace WelbeNor
                 AnswerOK();
             }
             else
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
         }
 
         //M1卡读扇区块
@@ -691,13 +691,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x09)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -706,7 +706,7 @@ namespace WelbeNor
             // before the card is touched.
             if (cMode != 0x60 && cMode != 0x61)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             
@@ -723,7 +723,7 @@ namespace WelbeNor
             iResult = rf_M1_authentication2(iDevice, cMode, block, ref pKey[0]);
             if (iResult != 0)
             {
-                AnswerErr(-14);
+                AnswerErr(Constants.COMM_TYPEA_AUTH_ERR);
                 return;
             }
             iResult = rf_M1_read(iDevice, block, ref pData[0], ref pLen);
@@ -731,7 +731,7 @@ namespace WelbeNor
             // returns 0. The reply is therefore always 16 data bytes, nGbRetLen=17.
             if (iResult != 0 ||pLen != 16)
             {
-                AnswerErr(-16);
+                AnswerErr(Constants.COMM_TYPEA_READ_ERR);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -757,20 +757,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x19)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             cMode = Constants.cGbReceData[3];
             if (cMode != 0x60 && cMode != 0x61)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -784,7 +784,7 @@ namespace WelbeNor
             iResult = rf_M1_authentication2(iDevice, cMode, block, ref pKey[0]);
             if (iResult != 0)
             {
-                AnswerErr(-14);
+                AnswerErr(Constants.COMM_TYPEA_AUTH_ERR);
                 return;
             }
 
@@ -803,7 +803,7 @@ namespace WelbeNor
                 AnswerOK();
             }
             else
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
         }
 
         //M1卡建立扇区块
@@ -818,20 +818,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0D)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             cMode = Constants.cGbReceData[3];
             if (cMode != 0x60 && cMode != 0x61)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -845,7 +845,7 @@ namespace WelbeNor
             iResult = rf_M1_authentication2(iDevice, cMode, block, ref pKey[0]);
             if (iResult != 0)
             {
-                AnswerErr(-14);
+                AnswerErr(Constants.COMM_TYPEA_AUTH_ERR);
                 return;
             }
 
@@ -860,7 +860,7 @@ namespace WelbeNor
                 AnswerOK();
             }
             else
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
         }
 
         //M1卡值增加块
@@ -875,20 +875,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0D)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             cMode = Constants.cGbReceData[3];
             if (cMode != 0x60 && cMode != 0x61)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -902,7 +902,7 @@ namespace WelbeNor
             iResult = rf_M1_authentication2(iDevice, cMode, block, ref pKey[0]);
             if (iResult != 0)
             {
-                AnswerErr(-14);
+                AnswerErr(Constants.COMM_TYPEA_AUTH_ERR);
                 return;
             }
 
@@ -917,7 +917,7 @@ namespace WelbeNor
                 AnswerOK();
             }
             else
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
         }
 
         //M1卡值降低块
@@ -933,20 +933,20 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0D)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             cMode = Constants.cGbReceData[3];
             if (cMode != 0x60 && cMode != 0x61)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -960,7 +960,7 @@ namespace WelbeNor
             iResult = rf_M1_authentication2(iDevice, cMode, block, ref pKey[0]);
             if (iResult != 0)
             {
-                AnswerErr(-14);
+                AnswerErr(Constants.COMM_TYPEA_AUTH_ERR);
                 return;
             }
 
@@ -980,7 +980,7 @@ namespace WelbeNor
                 AnswerOK();
             }
             else
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
         }
 
         //M1卡读块值
@@ -995,12 +995,12 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x09)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1008,7 +1008,7 @@ namespace WelbeNor
             cMode = Constants.cGbReceData[3];
             if (cMode != 0x60 && cMode != 0x61)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1022,13 +1022,13 @@ namespace WelbeNor
             iResult = rf_M1_authentication2(iDevice, cMode, block, ref pKey[0]);
             if (iResult != 0)
             {
-                AnswerErr(-14);
+                AnswerErr(Constants.COMM_TYPEA_AUTH_ERR);
                 return;
             }
             iResult = rf_M1_readval(iDevice, block, ref value);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             // For example, value=-1 gives FF FF FF FF and value=300 gives 00 00 01 2C. nGbRetLen=5
@@ -1052,27 +1052,27 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x03)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             iResult = rf_M1_restore(iDevice, Constants.cGbReceData[3]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
             iResult = rf_M1_transfer(iDevice, Constants.cGbReceData[4]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1089,18 +1089,18 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = rf_halt(iDevice);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1119,13 +1119,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1133,7 +1133,7 @@ namespace WelbeNor
             iResult = rf_atqb(iDevice, model, ref pData[0], ref pMsgLg);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pMsgLg; i++)
@@ -1157,13 +1157,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1171,7 +1171,7 @@ namespace WelbeNor
             iResult = rf_typea_rst(iDevice, model, ref pData[0], ref pMsgLg);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pMsgLg; i++)
@@ -1194,7 +1194,7 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
@@ -1202,7 +1202,7 @@ namespace WelbeNor
             // library.
             if (Constants.cGbReceData[1] < 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1213,7 +1213,7 @@ namespace WelbeNor
             iResult = rf_cos_command(iDevice, ref Constants.cGbReceData[3], cmdLen, ref pData[0], ref pMsgLg);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pMsgLg; i++)
@@ -1239,12 +1239,12 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cMode = Constants.cGbReceData[3];
@@ -1252,14 +1252,14 @@ namespace WelbeNor
             iResult = rf_request(iDevice, cMode, ref pTagType);
             if (iResult != 0)
             {
-                AnswerErr((int)(-10));
+                AnswerErr(Constants.COMM_TYPEA_REQUEST_ERR);
                 return;
             }
 
             iResult = rf_ul_select(iDevice, ref pSnr[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(-11));
+                AnswerErr(Constants.COMM_TYPEA_ANTICOLL_ERR);
                 return;
             }
 
@@ -1282,13 +1282,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1297,7 +1297,7 @@ namespace WelbeNor
             iResult = rf_M1_read(iDevice, block, ref pData[0], ref pLen);
             if (iResult != 0||pLen != 16)
             {
-                AnswerErr(-16);
+                AnswerErr(Constants.COMM_TYPEA_READ_ERR);
                 return;
             }
 
@@ -1320,13 +1320,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x06)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1339,7 +1339,7 @@ namespace WelbeNor
             iResult = rf_ul_write(iDevice, block, ref pData[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -1356,13 +1356,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cSectorNo = Constants.cGbReceData[3];
@@ -1370,7 +1370,7 @@ namespace WelbeNor
             iResult = rf_NFC_Select_Sector(iDevice, cSectorNo);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1385,13 +1385,13 @@ namespace WelbeNor
            
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1402,7 +1402,7 @@ namespace WelbeNor
             iResult = rf_Ntag_Get_Version(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1427,13 +1427,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x03)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1443,7 +1443,7 @@ namespace WelbeNor
             iResult = rf_Ntag_Fast_Read(iDevice, cStartAdr, EndAdr, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1462,13 +1462,13 @@ namespace WelbeNor
            
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1479,7 +1479,7 @@ namespace WelbeNor
             iResult = rf_Ntag_Read_CNT(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1502,20 +1502,20 @@ namespace WelbeNor
             
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x05)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             iResult = rf_Ntag_Password_Auth(iDevice, ref Constants.cGbReceData[3], ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1534,13 +1534,13 @@ namespace WelbeNor
             
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1551,7 +1551,7 @@ namespace WelbeNor
             iResult = rf_Ntag_Read_Signature(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1574,19 +1574,19 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             iResult = rf_st_select(iDevice, ref pData[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.cGbReceData[4] = pData[0];
@@ -1604,19 +1604,19 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             iResult = rf_st_completion(iDevice);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1634,18 +1634,18 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = rf_srix4k_getuid(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1668,13 +1668,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1683,7 +1683,7 @@ namespace WelbeNor
             iResult = rf_srix4k_readblock(iDevice, block, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1705,13 +1705,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x06)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1724,7 +1724,7 @@ namespace WelbeNor
             iResult = rf_srix4k_writeblock(iDevice, block, ref pData[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -1741,12 +1741,12 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x05)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1758,7 +1758,7 @@ namespace WelbeNor
             iResult = rf_sri512_writelockreg(iDevice, ref pData[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -1774,18 +1774,18 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = rf_srix4k_writelockreg(iDevice, Constants.cGbReceData[3]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1806,18 +1806,18 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             iResult = ISO15693_Inventory(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -1838,13 +1838,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x09)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1856,7 +1856,7 @@ namespace WelbeNor
             iResult = ISO15693_Stay_Quiet(iDevice, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -1873,13 +1873,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x09)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1891,7 +1891,7 @@ namespace WelbeNor
             iResult = ISO15693_Select(iDevice, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1909,13 +1909,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -1929,7 +1929,7 @@ namespace WelbeNor
             iResult = ISO15693_Reset_To_Ready(iDevice, model, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
@@ -1952,14 +1952,14 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             // Length 0x0C: [12] first block and [13] block count, in addition to the mode and UID.
             if (Constants.cGbReceData[1] != 0x0C)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -1974,14 +1974,14 @@ namespace WelbeNor
             // A count of zero is rejected as a frame error before the tag is addressed.
             if (number == 0)
             {
-                AnswerErr(-2);
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             iResult = ISO15693_Read(iDevice, model, ref pUID[0], block, number, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             // The returned length pLen comes from the library and is not checked against block
@@ -2008,7 +2008,7 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
@@ -2016,7 +2016,7 @@ namespace WelbeNor
             // bytes.
             if (Constants.cGbReceData[1] != 0x0F)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2036,7 +2036,7 @@ namespace WelbeNor
             iResult = ISO15693_Write(iDevice, model, ref pUID[0], block, ref pData[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2055,14 +2055,14 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             // Length 0x0B: [12] is the block to lock.
             if (Constants.cGbReceData[1] != 0x0B)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2077,7 +2077,7 @@ namespace WelbeNor
             iResult = ISO15693_Lock_Block(iDevice, model, ref pUID[0], block);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2096,14 +2096,14 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             // Length 0x0B: [12] is the AFI byte.
             if (Constants.cGbReceData[1] != 0x0B)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2117,7 +2117,7 @@ namespace WelbeNor
             iResult = ISO15693_Write_AFI(iDevice, model, ref pUID[0], AFI);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2135,13 +2135,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2154,7 +2154,7 @@ namespace WelbeNor
             iResult = ISO15693_Lock_AFI(iDevice, model, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2173,14 +2173,14 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             // Length 0x0B: [12] is the DSFID byte.
             if (Constants.cGbReceData[1] != 0x0B)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2194,7 +2194,7 @@ namespace WelbeNor
             iResult = ISO15693_Write_DSFID(iDevice, model, ref pUID[0], DSFID);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2212,13 +2212,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2231,7 +2231,7 @@ namespace WelbeNor
             iResult = ISO15693_Lock_DSFID(iDevice, model, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2252,13 +2252,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2271,7 +2271,7 @@ namespace WelbeNor
             iResult = ISO15693_Get_System_Information(iDevice, model, ref pUID[0], ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -2300,7 +2300,7 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
@@ -2308,7 +2308,7 @@ namespace WelbeNor
             // rejected here as well.
             if (Constants.cGbReceData[1] != 0x0C)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2322,14 +2322,14 @@ namespace WelbeNor
             number = Constants.cGbReceData[13];
             if (number == 0)
             {
-                AnswerErr(-2);
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
             iResult = ISO15693_Get_Block_Security(iDevice, model, ref pUID[0], block, number, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -2351,13 +2351,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2369,7 +2369,7 @@ namespace WelbeNor
             iResult = ISO15693_SET_EAS_ICODE(iDevice, model, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2387,13 +2387,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2405,7 +2405,7 @@ namespace WelbeNor
             iResult = ISO15693_RESET_EAS_ICODE(iDevice, model, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2423,13 +2423,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2441,7 +2441,7 @@ namespace WelbeNor
             iResult = ISO15693_LOCK_EAS_ICODE(iDevice, model, ref pUID[0]);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             Constants.nGbRetLen = 1;
@@ -2464,13 +2464,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x0A)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             model = Constants.cGbReceData[3];
@@ -2482,7 +2482,7 @@ namespace WelbeNor
             iResult = ISO15693_EAS_ALARM_ICODE(iDevice, model, ref pUID[0], ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -2509,13 +2509,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             bound = Constants.cGbReceData[3];
@@ -2523,14 +2523,14 @@ namespace WelbeNor
             iResult = rf_init_sam(iDevice, bound);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
 
             iResult = rf_sam_rst(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -2554,12 +2554,12 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] < 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cmdLen = (byte)(Constants.cGbReceData[1] - 0x01);
@@ -2567,7 +2567,7 @@ namespace WelbeNor
             iResult = rf_sam_cos(iDevice, ref Constants.cGbReceData[3], cmdLen, ref pData[0], ref pMsgLg);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pMsgLg; i++)
@@ -2591,13 +2591,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cSetting = Constants.cGbReceData[3];
@@ -2605,7 +2605,7 @@ namespace WelbeNor
             iResult = rf_sam_rst2(iDevice, cSetting, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -2631,12 +2631,12 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
             if (Constants.cGbReceData[1] < 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
             cSamNo = Constants.cGbReceData[3]; ;
@@ -2645,7 +2645,7 @@ namespace WelbeNor
             iResult = rf_sam_cos2(iDevice, cSamNo, ref Constants.cGbReceData[4], cmdLen, ref pData[0], ref pMsgLg);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pMsgLg; i++)
@@ -2666,13 +2666,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x01)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -2683,7 +2683,7 @@ namespace WelbeNor
             iResult = rf_felica_get_uid(iDevice, ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)
@@ -2703,13 +2703,13 @@ namespace WelbeNor
 
             if (!bConnectedDevice)
             {
-                AnswerErr((int)(-100));
+                AnswerErr(Constants.COMM_PORT_NOT_OPEN);
                 return;
             }
 
             if (Constants.cGbReceData[1] != 0x02)
             {
-                AnswerErr((int)(-2));
+                AnswerErr(Constants.COMM_PARA_ERR);
                 return;
             }
 
@@ -2720,7 +2720,7 @@ namespace WelbeNor
             iResult = rf_get_namecard_uid(iDevice, Constants.cGbReceData[3], ref pData[0], ref pLen);
             if (iResult != 0)
             {
-                AnswerErr((int)(iResult));
+                AnswerErr(iResult);
                 return;
             }
             for (int i = 0; i < pLen; i++)

@@ -567,7 +567,7 @@ namespace WelbeNor
                             break;
 
                         default:
-                            ReaderFuns.AnswerErr(-2);
+                            ReaderFuns.AnswerErr(Constants.COMM_PARA_ERR);
                             break;
                     }
                     session.Send(Constants.strGbRetData);
