@@ -257,31 +257,31 @@ namespace WelbeNor
         //报文回应-成功
         public static void AnswerOK()
         {
-            int nLingth = 0;
+            int nLength = 0;
             int i = 0;
             string strTemp = string.Empty;
 
             // nGbRetLen counts the status byte plus the data bytes. Adding the start, length and
             // marker bytes and the terminator gives 4 more. With data at index 4, the terminator
             // lands at 4+(nGbRetLen-1), directly after the data.
-            nLingth = 4 + Constants.nGbRetLen;
-            // The length byte holds nLingth-3, at most 255, so a reply of more than 253 data
+            nLength = 4 + Constants.nGbRetLen;
+            // The length byte holds nLength-3, at most 255, so a reply of more than 253 data
             // bytes cannot be framed and is answered as an overflow error.
-            if (nLingth - 3 > 0xFF)
+            if (nLength - 3 > 0xFF)
             {
                 AnswerErr(Constants.MI_OVERFLOW_ERR);
                 return;
             }
             Constants.cGbReceData[0] = 0x02;
-            Constants.cGbReceData[1] = System.Convert.ToByte(nLingth - 3);
-            Constants.cGbReceData[3] = System.Convert.ToByte(0x00);
+            Constants.cGbReceData[1] = System.Convert.ToByte(nLength - 3);
+            Constants.cGbReceData[3] = 0x00;
             // The terminator overwrites whatever request byte sat at that index. It must be
             // written after the data is copied in, which is why the caller fills the buffer first.
-            Constants.cGbReceData[nLingth - 1] = 0x03;
-            for (i = 0; i < nLingth; i++)
+            Constants.cGbReceData[nLength - 1] = 0x03;
+            for (i = 0; i < nLength; i++)
             {
                 // X2 gives two uppercase hex digits per byte, so the string length is always twice
-                // nLingth.
+                // nLength.
                 strTemp += Constants.cGbReceData[i].ToString("X2");
             }
             // The reply text is replaced, never appended, so only the most recent command's answer
@@ -293,18 +293,18 @@ namespace WelbeNor
         //报文回应-失败
         public static void AnswerErr(int nErrNo)
         {
-            int nLingth = 0;
+            int nLength = 0;
             int i = 0;
             string strTemp = string.Empty;
 
-            nLingth = 5;
+            nLength = 5;
             Constants.cGbReceData[0] = 0x02;
             Constants.cGbReceData[1] = 0x02;
             // Negative library results are narrowed the same way. Two codes that share a low byte
             // are indistinguishable to the client.
             Constants.cGbReceData[3] = (byte)(nErrNo);
             Constants.cGbReceData[4] = 0x03;
-            for (i = 0; i < nLingth; i++)
+            for (i = 0; i < nLength; i++)
             {
                 strTemp += Constants.cGbReceData[i].ToString("X2");
             }
@@ -431,10 +431,8 @@ namespace WelbeNor
             // and not checked, so closing an already closed port does not stop the connect.
             iResult = rf_ClosePort();
 
-            // These decimal strings are parsed to int, with the same effect as writing the numbers
-            // directly.
-            nVID = System.Convert.ToInt32("6790");
-            nPID = System.Convert.ToInt32("57360");
+            nVID = 6790;
+            nPID = 57360;
 
             iResult = rf_init_com(0, nVID, nPID);
 
@@ -851,7 +849,7 @@ namespace WelbeNor
 
             // Big-endian assembly: bytes 00 00 01 2C give 300, and FF FF FF FF gives -1, since the
             // top byte shifted by 24 fills the sign bit.
-            value = (int)(Constants.cGbReceData[11] << 0x18 | (int)Constants.cGbReceData[12] << 0x10 | (int)Constants.cGbReceData[13] << 0x08 | (int)Constants.cGbReceData[14]);
+            value = Constants.cGbReceData[11] << 0x18 | Constants.cGbReceData[12] << 0x10 | Constants.cGbReceData[13] << 0x08 | Constants.cGbReceData[14];
 
             iResult = rf_M1_initval(iDevice, block, value);
             if (iResult == 0)
@@ -907,7 +905,7 @@ namespace WelbeNor
             }
 
             // The same big-endian layout as ComM1InitValue. For example, 00 00 00 0A adds 10.
-            value = (int)(Constants.cGbReceData[11] << 0x18 | (int)Constants.cGbReceData[12] << 0x10 | (int)Constants.cGbReceData[13] << 0x08 | (int)Constants.cGbReceData[14]);
+            value = Constants.cGbReceData[11] << 0x18 | Constants.cGbReceData[12] << 0x10 | Constants.cGbReceData[13] << 0x08 | Constants.cGbReceData[14];
 
             iResult = rf_M1_increment(iDevice, block, value);
             if (iResult == 0)
@@ -970,9 +968,9 @@ namespace WelbeNor
                 strValue += Constants.cGbReceData[11 + i].ToString("X2");
             }
 
-            value = (int)(Constants.cGbReceData[11] << 0x18 | (int)Constants.cGbReceData[12] << 0x10 | (int)Constants.cGbReceData[13] << 0x08 | (int)Constants.cGbReceData[14]);
+            value = Constants.cGbReceData[11] << 0x18 | Constants.cGbReceData[12] << 0x10 | Constants.cGbReceData[13] << 0x08 | Constants.cGbReceData[14];
 
-            iResult = rf_M1_decrement(iDevice, block, (int)value);
+            iResult = rf_M1_decrement(iDevice, block, value);
             if (iResult == 0)
             {
                 Constants.nGbRetLen = 1;
